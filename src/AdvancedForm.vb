@@ -70,6 +70,7 @@ Public Class AdvancedForm
         ChckdLstBxGMEVersion.SelectedIndex = 0
         ChckdLstBxGMEVersion.SetItemChecked(0, True)
         MainForm.GMEVersion = 0
+        My.Settings.Mode = 0
 
         TxtBxIPAddress.Text = "192.168.42.137"
         My.Settings.IPAddress = "192.168.42.137"

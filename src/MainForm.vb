@@ -40,6 +40,7 @@ Public Class MainForm
         ' GetSerialNumber: 0 runs WriteNewData, any other value runs WriteNewDataOffshore, and 2
         ' stops before connecting.
         GMEVersion = My.Settings.Mode
+        GME700IP = My.Settings.IPAddress
     End Sub
 
 #Region "SSH setup"
@@ -60,11 +61,12 @@ Public Class MainForm
         Else
             Select Case GMEVersion
                 Case 0
-                    sshConnectionInfo = New PasswordConnectionInfo(GME700IP, My.Settings.Usr, "PASSWORD_PLACEHOLDER")
+                    sshConnectionInfo = New PasswordConnectionInfo(GME700IP, My.Settings.Usr, My.Settings.Pass)
                 Case 1
                     sshConnectionInfo = New PasswordConnectionInfo(GME700IP, My.Settings.OffshoreUsr, My.Settings.OffshorePass)
                 Case 2
                     MessageBox.Show("The unicontrol box can currently not be update with this program." & vbCrLf & "Please contact service@garveno.example if you have any issues.", "Not implemented", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    BntGoEnable(True)
                     Exit Sub
             End Select
 
