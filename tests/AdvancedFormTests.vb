@@ -1,3 +1,4 @@
+Imports System.IO
 Imports GME700_Updater
 
 <Collection("Program")>
@@ -10,7 +11,13 @@ Public Class AdvancedFormTests
 
     <Fact>
     Public Sub ChosenVersionIsTheOnlyOneCheckedAndReachesTheMainWindowAndTheNextStart()
-        Using app As New Program(0, "127.0.0.1")
+        Using app As New Program(Sub()
+                                     ' A first start: no saved settings, the address still at its default.
+                                     For Each saved In Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "user.config", SearchOption.AllDirectories)
+                                         If saved.Contains("GME700Updater.Tests") Then File.Delete(saved)
+                                     Next
+                                     Program.Settings.Reload()
+                                 End Sub)
             Dim advanced = OpenAdvanced(app)
             ' A click on an unchecked item checks it, then selects it.
             app.Get(Function()
@@ -24,6 +31,7 @@ Public Class AdvancedFormTests
         Program.Settings.Reload()
         Using app As New Program()
             Assert.Equal(1, app.Main.GMEVersion)
+            Assert.Equal("192.168.42.137", app.Main.GME700IP) ' saved too, though never changed
         End Using
     End Sub
 
