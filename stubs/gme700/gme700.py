@@ -9,7 +9,7 @@ software. A small SSH server on 127.0.0.1 port 22 (run it as root) that:
   new venv for what the device's shell installs, so that every start is a device due for the update.
 """
 import asyncio, fcntl, os, pty, shutil, subprocess, termios, time, warnings
-warnings.simplefilter("ignore")  # asyncssh's import warns of old ciphers that it never offers here
+warnings.simplefilter("ignore")  # asyncssh warns on import about deprecated ciphers
 import asyncssh
 
 HERE = os.path.dirname(os.path.abspath(__file__))
