@@ -20,11 +20,10 @@ Public Class AdvancedFormTests
                                  End Sub)
             Dim advanced = OpenAdvanced(app)
             ' A click on an unchecked item checks it, then selects it.
-            app.Get(Function()
-                        advanced.ChckdLstBxGMEVersion.SetItemChecked(1, True)
-                        advanced.ChckdLstBxGMEVersion.SelectedIndex = 1
-                        Return True
-                    End Function)
+            app.Do(Sub()
+                       advanced.ChckdLstBxGMEVersion.SetItemChecked(1, True)
+                       advanced.ChckdLstBxGMEVersion.SelectedIndex = 1
+                   End Sub)
             Assert.Equal({1}, app.Get(Function() advanced.ChckdLstBxGMEVersion.CheckedIndices.Cast(Of Integer).ToArray()))
             Assert.Equal(1, app.Main.GMEVersion)
         End Using
@@ -72,10 +71,7 @@ Public Class AdvancedFormTests
     Public Sub RestoreToDefaultShowsUsesAndSavesOnshoreAndTheDefaultAddress()
         Using app As New Program(1, "127.0.0.1")
             Dim advanced = OpenAdvanced(app)
-            app.Get(Function()
-                        advanced.BtnRestoreDefault.PerformClick()
-                        Return True
-                    End Function)
+            app.Do(Sub() advanced.BtnRestoreDefault.PerformClick())
             Assert.Equal({0}, app.Get(Function() advanced.ChckdLstBxGMEVersion.CheckedIndices.Cast(Of Integer).ToArray()))
             Assert.Equal("192.168.42.137", app.Get(Function() advanced.TxtBxIPAddress.Text))
             Assert.Equal(0, app.Main.GMEVersion)

@@ -55,6 +55,10 @@ Public NotInheritable Class Program
         Return CType(Main.Invoke(f), T)
     End Function
 
+    Public Sub [Do](action As Action)
+        Main.Invoke(action)
+    End Sub
+
     ''' <summary>Runs a click on the program's thread without waiting, since it may open a message box.</summary>
     Public Sub Click(action As Action)
         Main.BeginInvoke(action)
