@@ -25,9 +25,9 @@ Public Class AdvancedForm
                              MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
-        ' Only one item stays checked: checking one clears the rest, and unchecking the current
-        ' one checks it again.
-        If ChckdLstBxGMEVersion.GetItemChecked(index) Then
+        ' Only one item stays checked: checking one, or selecting another one (as the arrow keys
+        ' do), clears the rest and saves it as the mode; unchecking the current one checks it again.
+        If ChckdLstBxGMEVersion.GetItemChecked(index) OrElse index <> My.Settings.Mode Then
             For i = 0 To ChckdLstBxGMEVersion.Items.Count - 1
                 ChckdLstBxGMEVersion.SetItemChecked(i, False)
             Next
@@ -70,7 +70,6 @@ Public Class AdvancedForm
         ChckdLstBxGMEVersion.SelectedIndex = 0
         ChckdLstBxGMEVersion.SetItemChecked(0, True)
         MainForm.GMEVersion = 0
-        My.Settings.Mode = 0
 
         TxtBxIPAddress.Text = "192.168.42.137"
         My.Settings.IPAddress = "192.168.42.137"

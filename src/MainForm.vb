@@ -332,7 +332,7 @@ Public Class MainForm
             UpdateToolStripLabel("Uploading firmware ...")
             UpdatePercentage(SmallStep, (False))
             Using fileStream2 = Assembly.GetExecutingAssembly.GetManifestResourceStream("GME700_Updater.pypi.tar.gz")
-                sshClient.RunCommand(My.Settings.RemoveGMETempOffshore)
+                sshClient.RunCommand("rm -f " & My.Settings.BasePathPypi)
                 sftpClient.UploadFile(fileStream2, My.Settings.BasePathPypi, uploaded)
             End Using
 
@@ -453,8 +453,18 @@ Public Class MainForm
     End Sub
 
     Private Sub BackgroundWorkerMain_DoWork(sender As Object, e As ComponentModel.DoWorkEventArgs) Handles BackgroundWorkerMain.DoWork
-        ' The whole update runs on this worker thread, including its MessageBox calls.
-        StartConnection()
+        ' The whole update runs on this worker thread, including its MessageBox calls. A failure
+        ' after connecting (SFTP or a remote command) ends the run here and closes both sessions.
+        Try
+            StartConnection()
+        Catch ex As Exception
+            If Not sftpClient Is Nothing Then sftpClient.Disconnect()
+            sshClient.Disconnect()
+            UpdateToolStripLabel("Update failed, contact Garveno")
+            MessageBox.Show(ex.Message, "Update error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            UpdatePercentage(0, (False))
+            BntGoEnable(True)
+        End Try
     End Sub
 
     Private Sub MainForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing

@@ -31,7 +31,14 @@ Public Class AdvancedFormTests
         Using app As New Program()
             Assert.Equal(1, app.Main.GMEVersion)
             Assert.Equal("192.168.42.137", app.Main.GME700IP) ' saved too, though never changed
+            ' The arrow keys select an item without checking it.
+            Dim advanced = OpenAdvanced(app)
+            app.Do(Sub() advanced.ChckdLstBxGMEVersion.SelectedIndex = 0)
+            Assert.Equal({0}, app.Get(Function() advanced.ChckdLstBxGMEVersion.CheckedIndices.Cast(Of Integer).ToArray()))
+            Assert.Equal(0, app.Main.GMEVersion)
         End Using
+        Program.Settings.Reload()
+        Assert.Equal(0, Program.Settings.Mode)
     End Sub
 
     <Fact>

@@ -38,6 +38,20 @@ Public Class MainFormTests
     Public Sub OffshoreUpdateMovesTheOldFirmwareAndInstallsTheNewOne()
         Dim reboots = StandIn.Reboots()
         Using app As New Program(1, "127.0.0.1")
+            ' Declined once, the kept connection is used again while SFTP goes to a new address
+            ' that does not answer: the failure ends the run and closes the connection.
+            app.Click(Sub() app.Main.BtnGo.PerformClick())
+            app.Answer("User action required", "No")
+            app.WaitUntilDone()
+            app.Do(Sub() app.Main.GME700IP = "127.0.0.2") ' as Advanced options' Update does
+            app.Click(Sub() app.Main.BtnGo.PerformClick())
+            app.Answer("User action required", "Yes")
+            app.Answer("Update error", "OK")
+            app.WaitUntilDone()
+            Assert.Equal("Update failed, contact Garveno 0%", app.Status)
+            Assert.False(Program.Connected)
+
+            app.Do(Sub() app.Main.GME700IP = "127.0.0.1")
             app.Click(Sub() app.Main.BtnGo.PerformClick())
             app.Answer("User action required", "Yes")
             app.WaitUntilDone()

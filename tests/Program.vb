@@ -5,7 +5,7 @@ Imports GME700_Updater
 
 ''' <summary>
 ''' Starts the program as its users do, through My.Application, and acts on its windows as a user
-''' would. Disposing it closes the main window, which ends the program. Every start runs on the
+''' would. Disposing it closes its windows, which ends the program. Every start runs on the
 ''' same thread, since Windows Forms under Mono posts BackgroundWorker events to the first one.
 ''' </summary>
 Public NotInheritable Class Program
@@ -112,7 +112,13 @@ Public NotInheritable Class Program
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Main.BeginInvoke(Sub() Main.Close())
+        ' The other windows first: on the shared thread they would outlive this start.
+        Main.BeginInvoke(Sub()
+                             For Each other In Application.OpenForms.Cast(Of Form).Where(Function(f) f IsNot Main).ToArray()
+                                 other.Close()
+                             Next
+                             Main.Close()
+                         End Sub)
         Ended.WaitOne(30000)
     End Sub
 End Class
