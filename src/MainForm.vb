@@ -66,7 +66,7 @@ Public Class MainForm
                     sshConnectionInfo = New PasswordConnectionInfo(GME700IP, My.Settings.OffshoreUsr, My.Settings.OffshorePass)
                 Case 2
                     MessageBox.Show("The unicontrol box can currently not be update with this program." & vbCrLf & "Please contact service@garveno.example if you have any issues.", "Not implemented", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                    BntGoEnable(True)
+                    BtnGoEnable(True)
                     Exit Sub
             End Select
 
@@ -83,7 +83,7 @@ Public Class MainForm
                 Else
                     UpdateToolStripLabel("Connection failed")
                     UpdatePercentage(0, (False))
-                    BntGoEnable(True)
+                    BtnGoEnable(True)
                     Exit Sub 'exit sub if connection failed
                 End If
 
@@ -92,13 +92,13 @@ Public Class MainForm
                 UpdateToolStripLabel("Connection failed - GME-700 refused the connection")
                 MessageBox.Show("Please ensure that you have selected the correct GME-700 version.", "Connection refused")
                 UpdatePercentage(0, (False))
-                BntGoEnable(True)
+                BtnGoEnable(True)
                 Exit Sub
             Catch ex As Exception
                 UpdateToolStripLabel("Connection failed - GME-700 did not respond")
                 MessageBox.Show(ex.Message, "Error")
                 UpdatePercentage(0, (False))
-                BntGoEnable(True)
+                BtnGoEnable(True)
                 Exit Sub
             End Try
         End If
@@ -167,7 +167,7 @@ Public Class MainForm
             End If
         Else
             UpdatePercentage(0, (False))
-            BntGoEnable(True)
+            BtnGoEnable(True)
             UpdateToolStripLabel("Update procedure canceled by user.")
             ' CancelAsync only sets a flag. The worker ends when this method returns through
             ' StartConnection.
@@ -257,11 +257,11 @@ Public Class MainForm
             sshClient.RunCommand(My.Settings.RebootCmd)
 
             UpdatePercentage(SmallStep, (False))
-            BntGoEnable(True)
+            BtnGoEnable(True)
         Else
             UpdateToolStripLabel("Failed uploading, contact Garveno")
             UpdatePercentage(0, (False))
-            BntGoEnable(True)
+            BtnGoEnable(True)
         End If
         ' Both clients are closed after each run, so a later run connects again from the start.
         sftpClient.Disconnect()
@@ -380,11 +380,11 @@ Public Class MainForm
 
 
             UpdatePercentage(SmallStep, (False))
-            BntGoEnable(True)
+            BtnGoEnable(True)
         Else
             UpdateToolStripLabel("Failed uploading, contact Garveno")
             UpdatePercentage(0, (False))
-            BntGoEnable(True)
+            BtnGoEnable(True)
         End If
         sftpClient.Disconnect()
         sshClient.Disconnect()
@@ -393,11 +393,11 @@ Public Class MainForm
 #End Region
 
 #Region "Update main form"
-    Private Delegate Sub BntGoEnableDelegate(ByVal Input As Boolean)
-    Private Sub BntGoEnable(ByVal Input As Boolean)
+    Private Delegate Sub BtnGoEnableDelegate(ByVal Input As Boolean)
+    Private Sub BtnGoEnable(ByVal Input As Boolean)
         Try
             If Me.InvokeRequired Then
-                Me.Invoke(New BntGoEnableDelegate(AddressOf BntGoEnable), New Object() {Input})
+                Me.Invoke(New BtnGoEnableDelegate(AddressOf BtnGoEnable), New Object() {Input})
             Else
                 BtnGo.Enabled = Input
             End If
@@ -446,7 +446,7 @@ Public Class MainForm
     Private Sub BtnGo_Click(sender As Object, e As EventArgs) Handles BtnGo.Click
 
         ' Resets to 0% and disables BtnGo so a second run cannot start. Every finishing path
-        ' re-enables the button through BntGoEnable.
+        ' re-enables the button through BtnGoEnable.
         UpdatePercentage(0, (True))
         BtnGo.Enabled = False
         BackgroundWorkerMain.RunWorkerAsync()
@@ -463,7 +463,7 @@ Public Class MainForm
             UpdateToolStripLabel("Update failed, contact Garveno")
             MessageBox.Show(ex.Message, "Update error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             UpdatePercentage(0, (False))
-            BntGoEnable(True)
+            BtnGoEnable(True)
         End Try
     End Sub
 
