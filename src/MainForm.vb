@@ -8,7 +8,7 @@ Public Class MainForm
     Private Shared sshClient As SshClient
     Private Shared sftpClient As SftpClient
     Private Shared sshConnectionInfo As PasswordConnectionInfo
-    Private uploaded As ULong = 1
+    Private canOverride As Boolean = True
     Private Bigstep As Integer = 20
     Private NumberOfBigSteps As Integer = 2
     Private NumberOfSmallSteps As Integer = 12
@@ -202,7 +202,7 @@ Public Class MainForm
             Using fileStream = Assembly.GetExecutingAssembly.GetManifestResourceStream("GME700_Updater.gme.py")
                 ' The temp file is removed first so the upload starts from an empty target.
                 sshClient.RunCommand(My.Settings.RemoveGMETempOffshore)
-                sftpClient.UploadFile(fileStream, My.Settings.BasePathTempOffshore, uploaded)
+                sftpClient.UploadFile(fileStream, My.Settings.BasePathTempOffshore, canOverride)
             End Using
 
             UpdateToolStripLabel("Backing up old firmware")
@@ -219,7 +219,7 @@ Public Class MainForm
 
                 Using fileStream2 = Assembly.GetExecutingAssembly.GetManifestResourceStream("GME700_Updater.watchdog.py")
                     sshClient.RunCommand(My.Settings.RemoveWatchogTempOffshore)
-                    sftpClient.UploadFile(fileStream2, My.Settings.BasePathTempWatchdogOffshore, uploaded)
+                    sftpClient.UploadFile(fileStream2, My.Settings.BasePathTempWatchdogOffshore, canOverride)
                     UpdatePercentage(Bigstep, (False))
 
                     UpdateToolStripLabel("Changing rights")
@@ -293,7 +293,7 @@ Public Class MainForm
 
             Using fileStream = Assembly.GetExecutingAssembly.GetManifestResourceStream("GME700_Updater.gme.py")
                 sshClient.RunCommand(My.Settings.RemoveGMETemp)
-                sftpClient.UploadFile(fileStream, My.Settings.BasePathTemp, uploaded)
+                sftpClient.UploadFile(fileStream, My.Settings.BasePathTemp, canOverride)
             End Using
 
             UpdateToolStripLabel("Backing up old firmware")
@@ -312,7 +312,7 @@ Public Class MainForm
 
                     ' A failed watchdog upload is only reported; the update carries on.
                     Try
-                        sftpClient.UploadFile(fileStream2, My.Settings.BasePathTempWatchdog, uploaded)
+                        sftpClient.UploadFile(fileStream2, My.Settings.BasePathTempWatchdog, canOverride)
                     Catch ex As Exception
                         MessageBox.Show(ex.Message, "Update error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
@@ -333,7 +333,7 @@ Public Class MainForm
             UpdatePercentage(SmallStep, (False))
             Using fileStream2 = Assembly.GetExecutingAssembly.GetManifestResourceStream("GME700_Updater.pypi.tar.gz")
                 sshClient.RunCommand("rm -f " & My.Settings.BasePathPypi)
-                sftpClient.UploadFile(fileStream2, My.Settings.BasePathPypi, uploaded)
+                sftpClient.UploadFile(fileStream2, My.Settings.BasePathPypi, canOverride)
             End Using
 
             UpdatePercentage(SmallStep, (False))
