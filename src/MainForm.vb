@@ -341,7 +341,7 @@ Public Class MainForm
 
             ' Extracting into /var/lib/cloud9 creates the pypi folder that the shell changes into
             ' below.
-            Console.WriteLine(sshClient.RunCommand("tar -xzf /var/lib/cloud9/pypi.tar.gz -C /var/lib/cloud9").Result.ToString)
+            Console.WriteLine(sshClient.RunCommand("tar -xzf /var/lib/cloud9/pypi.tar.gz -C /var/lib/cloud9").Result)
             ' Each RunCommand runs in its own session, so a cd there would not carry over. The
             ' shell stream keeps the working directory for the install command.
             Dim shellStream As ShellStream = sshClient.CreateShellStream("Python install", 0, 0, 0, 0, 0)
